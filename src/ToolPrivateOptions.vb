@@ -7,7 +7,7 @@ Imports System.IO
 ''' property names as element names. The ComponentModel attributes only change how property editors
 ''' show them.
 ''' </summary>
-Friend Class ToolPrivateOptions
+Public Class ToolPrivateOptions
 
     Public Sub New()
     End Sub
