@@ -61,7 +61,8 @@ Namespace Behaviors
 
         ''' <summary>
         ''' Next moves to the step after the current one (after the last comes the first) and runs
-        ''' it; a step named in SwitchToStep follows it. Abort or Error ends the command.
+        ''' it; a step named in SwitchToStep follows it. Abort or Error ends the command. Next goes on
+        ''' from the handler's own current step, whatever step the caller gives.
         ''' </summary>
         Friend Function SwitchState(ByVal Transition As SwitchTransition, ByVal FromStep As Integer) As StateResult
             Dim AllSteps As Integer() = Steps
