@@ -142,16 +142,14 @@ Public Class JobTests
         Using host As New TestHost
             Dim dialog As LngSelect = host.OpenDialog()
             Dim start As Point = dialog.Location
-            Dim panelEvent As Reflection.MethodInfo() = {"OnMouseDown", "OnMouseMove", "OnMouseUp"}.Select(
-                Function(name) GetType(Control).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)).ToArray
             Dim args As New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)
             Cursor.Position = New Point(300, 300)
-            panelEvent(0).Invoke(dialog.FlowLayoutPanel1, {args})
+            TestHost.Raise(dialog.FlowLayoutPanel1, "OnMouseDown", args)
             Cursor.Position = New Point(340, 330)
-            panelEvent(1).Invoke(dialog.FlowLayoutPanel1, {args})
-            panelEvent(2).Invoke(dialog.FlowLayoutPanel1, {args})
+            TestHost.Raise(dialog.FlowLayoutPanel1, "OnMouseMove", args)
+            TestHost.Raise(dialog.FlowLayoutPanel1, "OnMouseUp", args)
             Cursor.Position = New Point(400, 400)
-            panelEvent(1).Invoke(dialog.FlowLayoutPanel1, {args})
+            TestHost.Raise(dialog.FlowLayoutPanel1, "OnMouseMove", args)
             Assert.Equal(New Point(start.X + 40, start.Y + 30), dialog.Location)
         End Using
     End Sub

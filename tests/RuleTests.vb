@@ -91,8 +91,7 @@ Public Class RuleTests
     Public Sub Escape_HidesTheDialogAndEndsTheCommand()
         Using host As New TestHost
             Dim dialog As LngSelect = host.OpenDialog()
-            GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
-                .Invoke(dialog, {New KeyPressEventArgs(ChrW(27))})
+            TestHost.Raise(dialog, "OnKeyPress", New KeyPressEventArgs(ChrW(27)))
             Assert.False(dialog.Visible)
             Assert.Null(MyCommands.CurrentCommand)
         End Using

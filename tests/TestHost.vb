@@ -56,6 +56,11 @@ Friend Class TestHost
         Return If(shown.Count = 1, shown(0), Nothing)
     End Function
 
+    ''' <summary>Raises a control's event as Windows Forms does, through its protected On... method.</summary>
+    Friend Shared Sub Raise(ByVal target As Control, ByVal method As String, ByVal args As EventArgs)
+        GetType(Control).GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, {args})
+    End Sub
+
     ''' <summary>Runs command 0 as the host does and gives its dialog.</summary>
     Friend Function OpenDialog() As LngSelect
         Start.OnCommand(0)
