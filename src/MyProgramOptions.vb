@@ -163,8 +163,8 @@ Friend Class MyProgramOptions
         End If
 
         ' A separate ProgramOptions instance is used, so the global options already loaded in
-        ' _Options stay unchanged.
-        myOpt.InitializeGlobal(True)
+        ' _Options stay unchanged. A failed write is told, as a failed folder is above.
+        If Not myOpt.InitializeGlobal(True) Then MsgBox(myOpt.GlobalError, MsgBoxStyle.Exclamation)
     End Sub
 
     ''' <summary>

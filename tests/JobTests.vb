@@ -181,6 +181,10 @@ Public Class JobTests
             Assert.StartsWith("The global preferences have another version", Assert.Single(texts))
             Assert.Contains(Path.Combine(upgradeFolder, "LngSw.xml"), texts(0))
             Assert.False(options.HasGlobalPrefs)
+
+            File.Delete(Path.Combine(upgradeFolder, "LngSw.xml"))
+            Directory.CreateDirectory(Path.Combine(upgradeFolder, "LngSw.xml"))
+            Assert.Single(MessageBoxes.Closed(Sub() options.SaveToUserUpgradePath(New ToolGlobalOptions, 2)))
         End Using
     End Sub
 
