@@ -25,7 +25,7 @@ Public Class LngSelect
   Dim Status As Integer
   Me.Text = ToolNls.GetNLString("Cmd1.CmdText", Status)
   ' A positive Status is taken as a failed lookup. Only the title gets a fallback.
-  If Status > 0 Then Me.Text = "Language Switch"
+  If Status > 0 Then Me.Text = MY_NAME
   Me.BtnAbort.Text = ToolNls.GetNLString("Form1.ButtonAbort", Status)
   Me.BtnOK.Text = ToolNls.GetNLString("Form1.ButtonOK", Status)
   Me.BtnAbort.AutoSizeMode = Windows.Forms.AutoSizeMode.GrowOnly
@@ -45,8 +45,8 @@ Public Class LngSelect
   'Récupère la position sauvegardée pour le mettre au bon endroit lorsqu'on
   ' affiche le formulaire pour la première fois lors de cette exécution.
   With ToolOptions.PrivateConfig
-   WindowsFormHelper.DefaultLeftOffset = 10
-   WindowsFormHelper.DefaultTopOffset = 120
+   WindowsFormHelper.DefaultLeftOffset = FORM_DEF_X
+   WindowsFormHelper.DefaultTopOffset = FORM_DEF_Y
    WindowsFormHelper.SetFormMode(Me, SEApplication, False, _
     MyCommands.CurrentCommand.CmdDefinition.DialogFloating, _
     .ToolForm1Left, .ToolForm1Top)

@@ -27,9 +27,9 @@ Class ToolCommands
         ' every command.
         TestActivation = True
 
-        ' Covers command 0 only, matching MY_TOOL_COMMAND_COUNT = 1. Adding a command means
-        ' raising this bound and configuring its definition below.
-        For i As Integer = 0 To 0
+        ' One definition for each of the MY_TOOL_COMMAND_COUNT commands. Adding a command means
+        ' raising that count and configuring its definition below.
+        For i As Integer = 0 To MY_TOOL_COMMAND_COUNT - 1
             NewC = New CommandDefinition(i)
             With NewC
                 ' Language keys are 1-based: command 0 reads "Cmd1.cmdText" and so on.
@@ -45,13 +45,13 @@ Class ToolCommands
 
         ' put in the definitions
         ' the text, icon and groups will be loaded from the language source
-        CmdDefinitions(0).RunAndTerminate = False
-        CmdDefinitions(0).Behavior = New ToolBehavior_SwitchLayer
-        CmdDefinitions(0).DoDialog = True
+        CmdDefinitions(CommandId.CmdSwitchLayer).RunAndTerminate = False
+        CmdDefinitions(CommandId.CmdSwitchLayer).Behavior = New ToolBehavior_SwitchLayer
+        CmdDefinitions(CommandId.CmdSwitchLayer).DoDialog = True
         ' InitStep casts the active dialog to LngSelect, so LngSelect must be the dialog
         ' registered for command 0.
-        CmdDefinitions(0).DialogTypes.Add(GetType(LngSelect))
-        CmdDefinitions(0).DialogFloating = False
+        CmdDefinitions(CommandId.CmdSwitchLayer).DialogTypes.Add(GetType(LngSelect))
+        CmdDefinitions(CommandId.CmdSwitchLayer).DialogFloating = False
 
         Return CmdDefinitions
     End Function
@@ -60,12 +60,12 @@ Class ToolCommands
         Dim envList As New List(Of EnvCommands)
         ' Category IDs are stored lowercased. Each entry enables command 0 in one environment.
         envList.Add(New EnvCommands() With {.Catid = "{08244193-B78D-11D2-9216-00C04F79BE98}".ToLower, _
-                .CommandIDs = New System.Collections.ObjectModel.Collection(Of Integer) From {0}})
+                .CommandIDs = New System.Collections.ObjectModel.Collection(Of Integer) From {CommandId.CmdSwitchLayer}})
         envList.Add(New EnvCommands() With {.Catid = "{F6031120-7D99-48a7-95FC-EEE8038D7996}".ToLower, _
-                .CommandIDs = New System.Collections.ObjectModel.Collection(Of Integer) From {0}})
+                .CommandIDs = New System.Collections.ObjectModel.Collection(Of Integer) From {CommandId.CmdSwitchLayer}})
 
         envList.Add(New EnvCommands() With {.Catid = "{8DBC3B5F-02D6-4241-BE96-B12EAF83FAE6}".ToLower, _
-                .CommandIDs = New System.Collections.ObjectModel.Collection(Of Integer) From {0}})
+                .CommandIDs = New System.Collections.ObjectModel.Collection(Of Integer) From {CommandId.CmdSwitchLayer}})
 
         Return envList
     End Function
@@ -104,7 +104,7 @@ Class ToolCommands
                     End If
                 End If
             End If
-            MsgBox(ErrMsg, MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "LngSw")
+            MsgBox(ErrMsg, MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, MY_SHORT_NAME)
             Error_Found = True
         End If
         Return Error_Found
@@ -225,7 +225,7 @@ Class ToolCommands
             Return 1
         End If
         Select Case CmdId
-            Case 0
+            Case CommandId.CmdSwitchLayer
                 'always active
                 Return 1
 
