@@ -76,7 +76,7 @@ Class ToolCommands
         Dim langEntry As String = String.Format("Cmd{0}.{1}", (index + 1).ToString, name)
         Dim txt As String = VALRETIATool.ToolNls.GetNLString(langEntry, errorCode)
         ' Once True, FoundError stays True. Every failed key shows its own message box.
-        FoundError = CBool(FoundError Or ShowLangFileError(errorCode, langEntry))
+        FoundError = FoundError Or ShowLangFileError(errorCode, langEntry)
         Return txt
     End Function
 
@@ -84,11 +84,11 @@ Class ToolCommands
         Dim errorCode As Integer
         Dim langEntry As String = String.Format("Cmd{0}.{1}", (index + 1).ToString, name)
         Dim txt As Integer = VALRETIATool.ToolNls.GetNLInt(langEntry, errorCode)
-        FoundError = CBool(FoundError Or ShowLangFileError(errorCode, langEntry))
+        FoundError = FoundError Or ShowLangFileError(errorCode, langEntry)
         Return txt
     End Function
 
-    Private Function ShowLangFileError(ByVal RC As Integer, ByVal Tip As String) As Object
+    Private Function ShowLangFileError(ByVal RC As Integer, ByVal Tip As String) As Boolean
         Dim Error_Found As Boolean = False
         Dim ErrMsg As String = ""
         ' Any nonzero code shows a box and counts as an error; codes 1 to 3 get a specific text.
