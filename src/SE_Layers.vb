@@ -135,11 +135,8 @@ Friend Class SE_Layers(Of T As DraftLayer)
     Friend Function ActivateLayer(ByVal DraftSheet As SolidEdgeDraft_VALRETIA.Sheet, ByVal LayerName As String) As Boolean
         If _ActiveLayerName = LayerName Then Return True
 
-        Dim daLayer As SolidEdgeFramework_VALRETIA.Layer = Nothing
-
-        Dim objEnumerable As IEnumerable(Of SolidEdgeFramework_VALRETIA.Layer) = _
-            Enumerable.OfType(Of SolidEdgeFramework_VALRETIA.Layer)(DraftSheet.Layers)
-        daLayer = objEnumerable.FirstOrDefault(Function(l) l.Name = LayerName)
+        Dim daLayer As SolidEdgeFramework_VALRETIA.Layer = _
+            DraftSheet.Layers.OfType(Of SolidEdgeFramework_VALRETIA.Layer)().FirstOrDefault(Function(l) l.Name = LayerName)
 
         If Not daLayer Is Nothing Then
             daLayer.Activate()
@@ -178,7 +175,7 @@ Friend Class SE_Layers(Of T As DraftLayer)
         If DraftLayers Is Nothing Then Return
 
         Dim objEnumerable As IEnumerable(Of SolidEdgeFramework_VALRETIA.Layer) = _
-            Enumerable.OfType(Of SolidEdgeFramework_VALRETIA.Layer)(DraftSheet.Layers)
+            DraftSheet.Layers.OfType(Of SolidEdgeFramework_VALRETIA.Layer)()
         For Each mDraftLayer As DraftLayer In _DraftLayers
             If mDraftLayer.IsLanguageLayer Then
                 Dim myLayer As SolidEdgeFramework_VALRETIA.Layer = _
