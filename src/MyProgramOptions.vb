@@ -99,7 +99,6 @@ Friend Class MyProgramOptions
     Friend ReadOnly Property GlobalPrefsUserPath() As String
         Get
             Dim strAppProposed As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
-            Dim r As String = ""
 
             strAppProposed = Path.Combine(strAppProposed, PRIVATE_CONFIG_FILE_SUB_PATH)
             Return Path.Combine(strAppProposed, "Upgrade")
@@ -135,7 +134,6 @@ Friend Class MyProgramOptions
     Public Sub SaveToUserUpgradePath(ByVal NewOpt As ToolGlobalOptions, ByVal NewVersion As Integer)
         Dim UsrUpgradePath As String = ""
         Dim myOpt As Framework.Config.ProgramOptions
-        Dim myGlobalPrefFilename As String = ""
 
         UsrUpgradePath = GlobalPrefsUserPath
 

@@ -40,9 +40,7 @@ Public Class ToolGlobalOptions
     ''' All fields are integers, so the MemberwiseClone copy is independent of the original.
     ''' </summary>
     Friend Function ShallowCopy() As ToolGlobalOptions
-        Dim myGlobalCopy As ToolGlobalOptions
-        myGlobalCopy = Me.MemberwiseClone
-        Return myGlobalCopy
+        Return Me.MemberwiseClone
     End Function
 
     Private Function ToXmlString() As String

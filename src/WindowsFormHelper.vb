@@ -106,8 +106,7 @@ Friend NotInheritable Class WindowsFormHelper
 
                 ' The result is ignored. The call clamps FrmLeft/FrmTop into the application
                 ' window or its screen, and leaves them unchanged for a minimized application.
-                If GetFormAppPosition(SEAppl, FormRECT, FrmLeft, FrmTop) Then
-                End If
+                Call GetFormAppPosition(SEAppl, FormRECT, FrmLeft, FrmTop)
 
                 'no stored location: use the default offsets
                 If FrmLeft = 0 And FrmTop = 0 Then
