@@ -11,19 +11,17 @@ Friend Class MyProgramOptions
 
     Private logger As log4net.ILog = log4net.LogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType)
 
-    Dim _Options As New Framework.Config.ProgramOptions(MY_NAME)
+    Dim _Options As New Framework.Config.ProgramOptions(MY_SHORT_NAME)
     Private _PrivateConfig As ToolPrivateOptions
     Private _GlobalConfig As ToolGlobalOptions
     Private _GlobalPrefFound As Boolean = False
     Private _GlobalPrefError As Boolean = False
     Private _GlobalPath As String
 
-    Private Const MY_NAME As String = "LngSw"
-
-    Friend Const GLOBAL_CONFIG_FILE_NAME As String = MY_NAME & ".xml"
+    Friend Const GLOBAL_CONFIG_FILE_NAME As String = MY_SHORT_NAME & ".xml"
 
     Private Const PRIVATE_CONFIG_FILE_SUB_PATH As String = "VALRETIA\VALRETIA_Tools"
-    Private Const PRIVATE_CONFIG_FILE_NAME As String = MY_NAME & ".xml"
+    Private Const PRIVATE_CONFIG_FILE_NAME As String = MY_SHORT_NAME & ".xml"
 
     Friend Property GlobalPath() As String
         Get
@@ -146,7 +144,7 @@ Friend Class MyProgramOptions
             End Try
         End If
 
-        myOpt = New Framework.Config.ProgramOptions(MY_NAME)
+        myOpt = New Framework.Config.ProgramOptions(MY_SHORT_NAME)
         myOpt.GlobalOptType = _Options.GlobalOptType
         myOpt.GlobalFileName = Path.Combine(UsrUpgradePath, GlobalConfigFilename)
         myOpt.AddGlobalOption(NewOpt)
@@ -173,10 +171,8 @@ Friend Class MyProgramOptions
 
         ' ---make sure private path and options are set---
         Me._PrivateConfig = New ToolPrivateOptions()
-        ' Same folder as PRIVATE_CONFIG_FILE_SUB_PATH under ApplicationData, built here by
-        ' concatenation.
         _Options.PrivatePath = System.Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData) _
-                & "\VALRETIA\VALRETIA_Tools"
+                & "\" & PRIVATE_CONFIG_FILE_SUB_PATH
 
         _Options.AddPrivateOption(Me._PrivateConfig)
         _Options.InitializePrivate()
