@@ -2,7 +2,7 @@ Imports SolidEdgeFramework_VALRETIA
 Imports SolidEdgeFrameworkSupport_VALRETIA
 Imports SolidEdgeDraft_VALRETIA
 
-Namespace SolidEge.Extensions
+Namespace SolidEdge.Extensions
 
 ''' <summary>
 ''' Name lookups on a Layers collection, which is 1-based. Names are compared ignoring case with the

@@ -1,4 +1,4 @@
-Namespace SolidEge.Extensions
+Namespace SolidEdge.Extensions
 
 Friend Module SheetExtensions
 
